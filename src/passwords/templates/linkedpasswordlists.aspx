@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="linkedpasswordlists.aspx.vb" Inherits="passwords_templates_linkedpasswordlists" ViewStateEncryptionMode="Always" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="linkedpasswordlists.aspx.vb" Inherits="passwords_templates_linkedpasswordlists" ViewStateEncryptionMode="Always" %>
 
 <!DOCTYPE html>
 
