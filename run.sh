@@ -2,13 +2,13 @@
 # ./run.sh start: installs what is missing, starts PostgreSQL, creates the database where it is
 # missing, builds, and serves the site until interrupted.
 # ./run.sh test: the same, then runs the tests against the site and stops what it started.
-set -e
+set -eo pipefail
 cd "$(dirname "$0")"
 root=$PWD
 port=${PORT:-8080}
 fastcgi_port=${FASTCGI_PORT:-9000}
 
-if ! command -v mono >/dev/null || ! command -v fastcgi-mono-server4 >/dev/null || ! command -v nginx >/dev/null || ! command -v pg_ctlcluster >/dev/null; then
+if ! command -v mono >/dev/null || ! command -v fastcgi-mono-server4 >/dev/null || ! command -v nginx >/dev/null || ! compgen -G '/usr/lib/postgresql/*/bin/postgres' >/dev/null; then
     apt-get update
     DEBIAN_FRONTEND=noninteractive apt-get install -y mono-devel mono-fastcgi-server4 nginx postgresql
 fi
@@ -51,7 +51,7 @@ http {
     }
 }
 CONF
-PATH=$root/stubs:$PATH MONO_IOMAP=all fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:$fastcgi_port >"$temp/fastcgi.log" 2>&1 &
+PATH=$root/stubs:$PATH fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:$fastcgi_port >"$temp/fastcgi.log" 2>&1 &
 nginx -c "$temp/nginx.conf" &
 address=http://127.0.0.1:$port/passwords/templates/default.aspx
 for i in $(seq 120); do
@@ -61,7 +61,9 @@ done
 
 case "$1" in
     test)
-        SITE=http://127.0.0.1:$port dotnet test tests ;;
+        SITE=http://127.0.0.1:$port dotnet test tests | tee "$temp/test.log" && status=0 || status=$?
+        sed -n 's/.*Failed: *\([0-9]*\), Passed: *\([0-9]*\).*/\2 passed, \1 failed/p' "$temp/test.log"
+        exit $status ;;
     *)
         echo "The site is at $address"
         wait ;;

@@ -6,7 +6,7 @@ Namespace Passwordstate
     ''' Runs SQL against the site's PostgreSQL database, named by the connection string
     ''' "PasswordLists" in web.config. Values are passed as the parameters @p0, @p1, ...
     ''' </summary>
-    Friend Module Database
+    Public Module Database
 
         Function Query(sql As String, ParamArray values() As Object) As DataTable
             Dim dt As New DataTable
