@@ -42,6 +42,7 @@ http {
     server {
         listen 127.0.0.1:$port;
         root $root/src;
+        charset utf-8;
         location / {
             include /etc/nginx/fastcgi_params;
             fastcgi_param PATH_INFO "";

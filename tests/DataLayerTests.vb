@@ -1,5 +1,6 @@
 ''' <summary>The rules of the data layer that the page's Save rests on.</summary>
 Public Class DataLayerTests
+    Inherits DatabaseTest
 
     <Fact>
     Public Sub EncryptingThenDecryptingAFieldGivesBackItsValues()

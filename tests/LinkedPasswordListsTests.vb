@@ -1,5 +1,6 @@
 ''' <summary>One test for each job of the Linked Password Lists page, through the running site.</summary>
 Public Class LinkedPasswordListsTests
+    Inherits DatabaseTest
 
     <Fact>
     Public Sub OpeningShowsTheAvailableAndTheLinkedLists()
