@@ -74,10 +74,11 @@ Public Class LinkedPasswordListsTests
     <Fact>
     Public Sub SavingLinksConvertsAndUnlinksThenGoesBackToTheAdminOverview()
         Dim tag = NewTag(), template = NewTemplate(tag, "Host;Free Text;True;False;;;100;True")
-        Dim added = NewList("Added", "\"), removed = NewList("Removed", "\", template)
+        Dim added = NewList("Added", "\"), removed = NewList("Removed", "\", template), hidden = NewList("Hidden", "\", template)
         Query("INSERT INTO Passwords (PasswordListID, Title, GenericField1) VALUES (@p0, 'Server', 'db01')", CInt(added))
         Dim page = OpenPage(tag, "/admin/templates/default.aspx")
 
+        page.PostBack("__EVENTTARGET", "tbAvailableFilter2", "tbAvailableFilter2", "Removed")
         page.PostBack("AvailablePasswordLists", added, "LinkButton", ">>")
         page.PostBack("LinkedPasswordLists", removed, "UnlinkButton", "<<")
         page.PostBack("__EVENTTARGET", "SaveButton")
@@ -85,6 +86,7 @@ Public Class LinkedPasswordListsTests
         Assert.Equal("/admin/templates/default.aspx", page.Location)
         Assert.Equal(template, TemplateOf(added))
         Assert.Equal("", TemplateOf(removed))
+        Assert.Equal(template, TemplateOf(hidden))
         Assert.Equal("Host;Free Text;True;False;;;100;True", Query("SELECT GenericField1_Settings FROM PasswordLists WHERE PasswordListID = @p0", CInt(added)).Rows(0)(0))
         Assert.NotEqual("db01", FieldValues(added, "GenericField1")(0))
         PasswordList.DecryptGenericFieldValues(added, "GenericField1")

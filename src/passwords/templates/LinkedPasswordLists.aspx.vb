@@ -394,9 +394,9 @@ Public Class passwords_templates_linkedpasswordlists
 
 
     ''' <summary>
-    ''' Save works in two passes over the rows linked to this template: first it unlinks lists no
-    ''' longer in the Linked box, then it links lists that are new to it. Nothing is written to the
-    ''' database before this handler runs, so Link, Unlink and the filters only change what the page
+    ''' Save works in two passes over the rows linked to this template: first it unlinks lists that
+    ''' were shown in the Linked box and are no longer there, then it links lists that are new to
+    ''' it. Nothing is written to the database before this handler runs, so Link, Unlink and the filters only change what the page
     ''' shows.
     ''' </summary>
     Protected Sub SaveButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SaveButton.Click
@@ -410,9 +410,10 @@ Public Class passwords_templates_linkedpasswordlists
             ' are unlinked.
             If row("PasswordListTemplateID").ToString <> "" Then
 
-                ' Any list linked to this template whose ID is not in the Linked box is unlinked,
-                ' including one hidden from the box by its filter.
-                If LinkedPasswordLists.FindItemByValue(row("PasswordListID").ToString) Is Nothing Then
+                ' A list linked to this template that was shown in the Linked box (it is in
+                ' Hidden_LinkedPasswordLists) and is no longer there is unlinked. One hidden from the
+                ' box by its filter stays linked.
+                If LinkedPasswordLists.FindItemByValue(row("PasswordListID").ToString) Is Nothing And Hidden_LinkedPasswordLists.FindItemByValue(row("PasswordListID").ToString) IsNot Nothing Then
                     Passwordstate.PasswordList.UnlinkPasswordListFromTemplate(row("PasswordListID").ToString)
                 End If
 
@@ -647,8 +648,10 @@ Public Class passwords_templates_linkedpasswordlists
 
     ''' <summary>
     ''' Clearing the Linked filter reloads both boxes from the database, dropping unsaved moves.
+    ''' The hidden box is cleared first, as when the filter changes.
     ''' </summary>
     Protected Sub rbtnClear2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles rbtnClear2.Click
+        Hidden_LinkedPasswordLists.Items.Clear()
         tbAvailableFilter2.Text = ""
         Populate_PasswordLists()
     End Sub
