@@ -396,8 +396,8 @@ Public Class passwords_templates_linkedpasswordlists
     ''' <summary>
     ''' Save works in two passes over the rows linked to this template: first it unlinks lists that
     ''' were shown in the Linked box and are no longer there, then it links lists that are new to
-    ''' it. Nothing is written to the database before this handler runs, so Link, Unlink and the filters only change what the page
-    ''' shows.
+    ''' it. Nothing is written to the database before this handler runs, so Link, Unlink and the
+    ''' filters only change what the page shows.
     ''' </summary>
     Protected Sub SaveButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SaveButton.Click
 
