@@ -14,7 +14,11 @@ if ! command -v mono >/dev/null || ! command -v fastcgi-mono-server4 >/dev/null 
 fi
 
 cluster=$(pg_lsclusters -h | head -n 1 | cut -d ' ' -f 1,2)
-pg_lsclusters -h | head -n 1 | grep -q online || pg_ctlcluster $cluster start
+if ! pg_lsclusters -h | head -n 1 | grep -q online; then
+    # A server that was killed leaves its socket lock behind, and a new process may have its PID.
+    rm -f /var/run/postgresql/.s.PGSQL.*
+    pg_ctlcluster $cluster start
+fi
 if [ "$(runuser -u postgres -- psql -tAc "SELECT 1 FROM pg_database WHERE datname = 'linkedpasswordlists'")" != 1 ]; then
     runuser -u postgres -- psql -c "CREATE ROLE linkedpasswordlists LOGIN PASSWORD 'linkedpasswordlists'" || true
     runuser -u postgres -- createdb -O linkedpasswordlists linkedpasswordlists
