@@ -270,13 +270,11 @@ Public Class passwords_templates_linkedpasswordlists
         AvailablePasswordLists.Items.Clear()
 
         Dim dt As DataTable = Passwordstate.PasswordListTemplate.QueryLinkedTemplateToPasswordLists("")
-        Dim intCounter1 As Integer = 0
         Dim intCounter2 As Integer = 0
 
         For Each row As DataRow In dt.Rows
 
             Dim NewListBoxItem As New RadListBoxItem
-            Dim HiddenListBoxItem As New RadListBoxItem
 
             If row("TreePath").ToString() = "\" Then
                 NewListBoxItem.Text = row("TreePath").ToString() & row("PasswordList")
@@ -481,8 +479,6 @@ Public Class passwords_templates_linkedpasswordlists
     ''' encryption and decrypts otherwise. Where they match, it does nothing.
     ''' </summary>
     Sub EncryptDecryptGenericFields(ByVal PasswordListID As String)
-
-        Dim Orig_PasswordList As String = ""
 
         Dim dt As New DataTable
         dt = Passwordstate.PasswordList.QueryPasswordListColumnSettings(PasswordListID)
