@@ -459,12 +459,12 @@ Public Class passwords_templates_linkedpasswordlists
     ''' Scans every item without stopping at the first match. It returns True when any item's Value
     ''' equals the given text.
     ''' </summary>
-    Protected Function ListBoxContains(ByVal myRadListBox As RadListBox, ByVal intValue As String) As Boolean
+    Protected Function ListBoxContains(ByVal myRadListBox As RadListBox, ByVal strValue As String) As Boolean
 
         Dim bExistsAlready As Boolean = False
 
         For i As Integer = 0 To myRadListBox.Items.Count - 1
-            If myRadListBox.Items(i).Value = intValue Then
+            If myRadListBox.Items(i).Value = strValue Then
                 bExistsAlready = True
             End If
         Next
